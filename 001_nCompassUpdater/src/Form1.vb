@@ -108,7 +108,7 @@ Public Class Form1
             'delete the files
             fileList = System.IO.Directory.GetFiles(C_ceDir & "StartUp\")
             For Each fileName In fileList
-                If Not (fileName = C_ceDir & "StartUp\" & "desktop.ini") Then
+                If Not (System.IO.Path.GetFileName(fileName) = "desktop.ini") Then
                     System.IO.File.Delete(fileName)
                 End If
             Next
