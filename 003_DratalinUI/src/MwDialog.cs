@@ -74,6 +74,7 @@ namespace Dratalin.UI
             // 
             this.ClientSize = new System.Drawing.Size(290, 320);
             this.ControlBox = false;
+            this.StartPosition = System.Windows.Forms.FormStartPosition.Manual;
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None;
             this.Controls.Add(this.mwList1);
             this.Text = "MwDialog";

@@ -697,7 +697,7 @@ namespace Dratalin.UI
                 if (m_Titlebar != null)
                     m_ListRectangle = m_Titlebar.Draw(m_Padding, g, m_ListRectangle, DesignMode);
 
-                PositionScrollBar(true, m_ListRectangle);
+                PositionScrollBar(m_VScroll.Visible, m_ListRectangle);
             }
             else
             {
