@@ -1,0 +1,46 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+using Xunit;
+
+namespace Dratalin.UI.Tests
+{
+    public class MwDialogTests
+    {
+        [Fact]
+        public void ChoosingAnItemEndsShowDialogWithItsResultCentredOnTheParent()
+        {
+            Form parent = new Form();
+            parent.StartPosition = FormStartPosition.Manual;
+            parent.Location = Point.Empty;
+            parent.Size = new Size(640, 480);
+            parent.Show();
+            MwDialog dialog = new MwDialog();
+            dialog.Text = "Pump";
+            dialog.DialogItems.Add(new DialogItem(new string[] { "Start", "Run the pump" }, null, DialogResult.Yes));
+            dialog.DialogItems.Add(new DialogItem(new string[] { "Stop" }, null, DialogResult.No));
+            Point shownAt = Point.Empty;
+            string title = null;
+
+            Timer chooser = new Timer();
+            chooser.Interval = 100;
+            chooser.Tick += delegate
+            {
+                chooser.Stop();
+                shownAt = dialog.Location;
+                title = dialog.Titlebar.Text;
+                MwList list = (MwList)dialog.Controls[0];
+                Ui.Click(list, Ui.Centre(list.ListItems[1].Rectangle));
+            };
+            chooser.Start();
+
+            DialogResult result = dialog.ShowDialog(parent);
+
+            Assert.Equal(DialogResult.No, result);
+            Assert.Equal("Pump", title);
+            Assert.Equal(new Point((parent.Width - dialog.Width) / 2, (parent.Height - dialog.Height) / 2), shownAt);
+            dialog.Dispose();
+            parent.Dispose();
+        }
+    }
+}
