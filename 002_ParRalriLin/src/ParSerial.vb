@@ -1,5 +1,3 @@
-Imports System.IO.Ports
-
 ''' <summary>
 ''' The serial port under ParCommClient, port n being COMn. Parity, StopBits, RTSMode and DTRMode
 ''' take the numbering of the enums in SerialSettings.
@@ -45,12 +43,12 @@ Friend Class ParSerial
                 m_Port.Handshake = Handshake.RequestToSend
             Else
                 m_Port.RtsEnable = (RTSMode = SerialSettings.RTSMode.rtsEnable)
+                m_RTSToggle = (RTSMode = SerialSettings.RTSMode.rtsToggle)
             End If
             m_Port.DtrEnable = (DTRMode <> SerialSettings.DTRMode.dtrDisable)
 
             m_CTSEnable = CTSEnable
             m_DSROutFlow = (DSROutFlow <> 0)
-            m_RTSToggle = (RTSMode = SerialSettings.RTSMode.rtsToggle)
             m_RTSOnDelay = RTSOnDelay
             m_RTSOffDelay = RTSOffDelay
 
