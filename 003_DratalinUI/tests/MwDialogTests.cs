@@ -22,15 +22,23 @@ namespace Dratalin.UI.Tests
             Point shownAt = Point.Empty;
             string title = null;
 
+            int ticks = 0;
             Timer chooser = new Timer();
             chooser.Interval = 100;
             chooser.Tick += delegate
             {
+                MwList list = (MwList)dialog.Controls[0];
+                // Under load the timer can fire before the list's first paint lays out its items;
+                // after 5 s the dialog is ended with Abort so that the test fails, not hangs.
+                if (list.ListItems[1].Rectangle.IsEmpty && ++ticks < 50)
+                    return;
                 chooser.Stop();
                 shownAt = dialog.Location;
                 title = dialog.Titlebar.Text;
-                MwList list = (MwList)dialog.Controls[0];
-                Ui.Click(list, Ui.Centre(list.ListItems[1].Rectangle));
+                if (list.ListItems[1].Rectangle.IsEmpty)
+                    dialog.DialogResult = DialogResult.Abort;
+                else
+                    Ui.Click(list, Ui.Centre(list.ListItems[1].Rectangle));
             };
             chooser.Start();
 
