@@ -24,6 +24,7 @@ Partial Class Form1
         '
         'btnSet
         '
+        Me.btnSet.BackColor = System.Drawing.SystemColors.Control
         Me.btnSet.Font = New System.Drawing.Font("Tahoma", 36.0!, System.Drawing.FontStyle.Bold)
         Me.btnSet.Location = New System.Drawing.Point(209, 164)
         Me.btnSet.Name = "btnSet"
