@@ -50,5 +50,26 @@ namespace Dratalin.UI.Tests
             dialog.Dispose();
             parent.Dispose();
         }
+
+        [Fact]
+        public void DraggingTheTitlebarMovesTheDialogByTheOffsetUntilRelease()
+        {
+            MwDialog dialog = new MwDialog();
+            dialog.Location = new Point(100, 50);
+            dialog.Show();
+            MwList list = (MwList)dialog.Controls[0];
+            // The title bar runs across the top of the list, below its one-pixel border.
+            Point grip = new Point(list.Width / 2, 5);
+
+            Ui.Press(list, grip);
+            Ui.Move(list, new Point(grip.X + 50, grip.Y + 30));
+            Point moved = dialog.Location;
+            Ui.Release(list, new Point(grip.X + 50, grip.Y + 30));
+            Ui.Move(list, new Point(grip.X + 90, grip.Y + 90));
+
+            Assert.Equal(new Point(150, 80), moved);
+            Assert.Equal(new Point(150, 80), dialog.Location);
+            dialog.Dispose();
+        }
     }
 }
