@@ -46,9 +46,9 @@ Public Class Form1
             If System.IO.File.Exists(C_ceDir & "vncActive.txt") Then
                 blnVNCChk = True
             End If
-            If System.IO.Directory.Exists(C_ceDir & "nk\Orion nCompass") Then
+            If System.IO.Directory.Exists(C_ceDir & "nk\Orion nCompass") AndAlso System.IO.Directory.Exists(C_usbMedia & "nk\Orion nCompass") Then
                 ' Removing the old tree first keeps files dropped from the new version from
-                ' lingering in flash.
+                ' lingering in flash; it stays when the stick has no new tree to copy.
                 System.IO.Directory.Delete(C_ceDir & "nk\Orion nCompass", True)
             End If
             CopyDirectory(C_usbMedia & "nk\Orion nCompass", C_ceDir & "nk\Orion nCompass", True)

@@ -111,6 +111,7 @@ Public Class Form1Tests
         Assert.Equal({"Setup"}, m_Captions)
         Assert.True(Ctl("btnSet").Enabled)
         Assert.False(Ctl("pBar").Visible)
+        Assert.True(File.Exists(Flash & "nk/Orion nCompass/Old/stale.txt"))
     End Sub
 
     <Fact>
