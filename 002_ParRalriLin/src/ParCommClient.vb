@@ -52,7 +52,8 @@ Friend Class ParCommClient
     Private m_Running As Boolean = False
     Private m_tcpClient As TcpClient
     Private m_pSerial As ParSerial
-    Private m_arrWrites As New System.Collections.Queue()
+    ' Synchronized, since QueueWrite runs on the caller's thread and GetNextWrite on the worker.
+    Private m_arrWrites As System.Collections.Queue = System.Collections.Queue.Synchronized(New System.Collections.Queue())
 
     Public Sub New()
         ActiveThread = Nothing
@@ -132,9 +133,9 @@ Friend Class ParCommClient
                 RaiseEvent CommResult(CommError.COMMERR_NOCONNECT)
                 Connected = False
             End Try
-            ' blnSleeping is never reset, so the open above is only tried on this thread's first
-            ' pass.
-            blnSleeping = True
+            ' Set while the link is up, so a link that drops is opened again from the pass after
+            ' next, and a failed open is tried again on the next pass.
+            blnSleeping = Connected
 
             ' try to read
             Try
@@ -166,8 +167,8 @@ Friend Class ParCommClient
                 End If
 
             Catch
-                ' Exceptions from writing land here and clear Connected; read errors are swallowed
-                ' inside ReadComm and leave Connected set.
+                ' Exceptions from writing land here and clear Connected; read errors clear it
+                ' inside ReadComm.
                 Connected = False
             End Try
 
@@ -195,6 +196,7 @@ Friend Class ParCommClient
                     End If
             End Select
         Catch
+            Connected = False
             Return 0
         End Try
 

@@ -34,6 +34,7 @@ Public Class clsDebug
     ''' </summary>
     Public Sub Log(ByVal str1 As String)
         Try
+            If Not IsNothing(textBox) Then textBox.AppendText(str1 + vbCrLf)
             AddText(fs, str1 + vbCrLf)
         Catch
         End Try
@@ -41,6 +42,7 @@ Public Class clsDebug
 
     Public Sub LogWOLine(ByVal str1 As String)
         Try
+            If Not IsNothing(textBox) Then textBox.AppendText(str1)
             AddText(fs, str1)
         Catch ex As Exception
         End Try
@@ -56,5 +58,6 @@ Public Class clsDebug
     Private Shared Sub AddText(ByVal fs As FileStream, ByVal value As String)
         Dim info As Byte() = New UTF8Encoding(True).GetBytes(value)
         fs.Write(info, 0, info.Length)
+        fs.Flush()
     End Sub
 End Class

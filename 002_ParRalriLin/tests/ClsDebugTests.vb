@@ -21,4 +21,15 @@ Public Class ClsDebugTests
         Assert.Equal(Text.Encoding.UTF8.GetBytes("Zähler 1" & vbCrLf & "ende"), File.ReadAllBytes(path))
         File.Delete(path)
     End Sub
+
+    <Fact>
+    Public Sub LoggerOnATextBoxShowsEachMessage()
+        Dim box As New TextBox With {.Text = "earlier"}
+        Dim log As New clsDebug(box)
+
+        log.Log("Zähler 1")
+        log.LogWOLine("ende")
+
+        Assert.Equal("Zähler 1" & vbCrLf & "ende", box.Text)
+    End Sub
 End Class

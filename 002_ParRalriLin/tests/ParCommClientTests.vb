@@ -89,10 +89,12 @@ Public Class ParCommClientTests
         Assert.True(m_Client.Connected)
 
         WaitFor(Function() Not m_Client.Connected)
+        WaitFor(Function() m_Results.Count >= 2)
+        Assert.Equal(ParCommClient.CommError.COMMERR_SUCCESS, m_Results(1))
     End Sub
 
     <Fact>
-    Public Sub PortNobodyListensOnGivesNoConnect()
+    Public Sub PortNobodyListensOnGivesNoConnectUntilItListens()
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
         m_Client.IPPort = CType(probe.LocalEndpoint, IPEndPoint).Port
@@ -103,8 +105,12 @@ Public Class ParCommClientTests
         m_Client.StartThread()
 
         WaitFor(Function() m_Results.Count > 0)
-        Assert.Equal(ParCommClient.CommError.COMMERR_NOCONNECT, Assert.Single(m_Results))
+        Assert.Equal(ParCommClient.CommError.COMMERR_NOCONNECT, m_Results(0))
         Assert.False(m_Client.Connected)
+
+        m_Listener = New TcpListener(IPAddress.Loopback, m_Client.IPPort)
+        m_Listener.Start()
+        WaitFor(Function() m_Client.Connected)
     End Sub
 
     <Fact>
