@@ -15,7 +15,7 @@ namespace Dratalin.UI.Example
 
         public ExampleForm()
         {
-            // At the screen's corner, as on the device, so that MwDialog centres over the form.
+            // At the screen's corner, as on the device.
             StartPosition = FormStartPosition.Manual;
             Location = Point.Empty;
             ClientSize = new Size(480, 400);

@@ -102,6 +102,11 @@ namespace Dratalin.UI
 					Graphics.ReleaseHdc(hdc);
 				}
 			}
+			catch (DllNotFoundException)
+			{
+				// Off the device the caller's catch tries the desktop library instead.
+				throw;
+			}
 			catch
 			{
 			}
@@ -163,8 +168,8 @@ namespace Dratalin.UI
 					}
 					catch
 					{
-						// The native helpers already catch their own exceptions, so this block
-						// only runs if an error escapes them.
+						// Reached when Coredll.dll is missing, which GradientFillRect lets
+						// escape; the desktop helper catches its own exceptions.
 						if(!GradientFillRect32(g, rc, StartColor, EndColor, Gradient == Gradient.Vertical))
 							g.FillRectangle(b, rc);
 					}

@@ -25,10 +25,10 @@ namespace Dratalin.UI
             // measures with the caller's font directly.
             if(m_fontRatio != 1)
             {
-                // The scaled font is created on every call and not disposed here. Example: a 10pt
+                // The scaled font is created on every call and disposed after use. Example: a 10pt
                 // font with ratio 1.5 is measured at 15pt.
-                Font tmpFont = new Font(font.Name, font.Size * m_fontRatio, font.Style);
-                return g.MeasureString(label, tmpFont);
+                using (Font tmpFont = new Font(font.Name, font.Size * m_fontRatio, font.Style))
+                    return g.MeasureString(label, tmpFont);
             }
             else
                 return g.MeasureString(label, font);
@@ -40,6 +40,7 @@ namespace Dratalin.UI
             {
                 Font tmpFont = new Font(font.Name, font.Size * m_fontRatio, font.Style);
                 g.DrawString(str, tmpFont, brush, x, y);
+                tmpFont.Dispose();
             }
             else
                 g.DrawString(str, font, brush, x, y);
@@ -53,6 +54,7 @@ namespace Dratalin.UI
             {
                 Font tmpFont = new Font(font.Name, font.Size * m_fontRatio, font.Style);
                 g.DrawString(str, tmpFont, brush, rect.X, rect.Y);
+                tmpFont.Dispose();
             }
             else
                 g.DrawString(str, font, brush, rect.X, rect.Y);
@@ -67,6 +69,7 @@ namespace Dratalin.UI
                 // right edge. Text wider than the rectangle starts left of rect.X.
                 float x = rect.X + (rect.Width - g.MeasureString(str, tmpFont).Width);
                 g.DrawString(str, tmpFont, brush, x, rect.Y);
+                tmpFont.Dispose();
             }
             else
             {
@@ -84,6 +87,7 @@ namespace Dratalin.UI
                 // give x = rect.X + 20.
                 float x = rect.X + (rect.Width - g.MeasureString(str, tmpFont).Width) / 2;
                 g.DrawString(str, tmpFont, brush, x, rect.Y);
+                tmpFont.Dispose();
             }
             else
             {

@@ -46,8 +46,10 @@ namespace Dratalin.UI
 				if (m_ForeColor != value)
 				{
 					m_ForeColor = value; 
-					// The cached brush is dropped so the next FontBrush call builds one with the
-					// new colour.
+					// The cached brush is disposed and dropped so the next FontBrush call builds
+					// one with the new colour.
+					if (m_FontBrush != null)
+						m_FontBrush.Dispose();
 					m_FontBrush = null;
 				}
 			}
@@ -61,6 +63,8 @@ namespace Dratalin.UI
 				if (m_SelectedForeColor != value)
 				{
 					m_SelectedForeColor = value; 
+					if (m_SelectedFontBrush != null)
+						m_SelectedFontBrush.Dispose();
 					m_SelectedFontBrush = null;
 				}
 			}

@@ -52,7 +52,7 @@ namespace Dratalin.UI
         {
             get
             {
-                return true;
+                return false;
             }
         }
 

@@ -278,8 +278,6 @@ namespace Dratalin.UI
 			if (m_Image == null)
 				m_ImageRectangle = Rectangle.Empty;
 
-			// Text alone may still be null when an image exists, in which case Text.Length below
-			// throws.
 			if (Text == null && m_Image == null)
 			{
 				m_Rectangle = Rectangle.Empty;
@@ -287,7 +285,9 @@ namespace Dratalin.UI
 				return RectangleF.Empty;
 			}
 
-			Lines = Text.Length;
+			// An image without text is laid out on one empty line.
+			string[] TextLines = Text == null ? new string[] { "" } : Text;
+			Lines = TextLines.Length;
 
 			// Text begins after the left padding and, when there is an icon, after its width plus
 			// a second padding.
@@ -305,7 +305,7 @@ namespace Dratalin.UI
 				if (LineFormats.Count >= (LineIndex + 1))
 					DefaultFormat = (LineFormat)LineFormats[LineIndex];
 
-				DrawString = DefaultFormat.IndentString + Text[LineIndex];
+				DrawString = DefaultFormat.IndentString + TextLines[LineIndex];
 				TextRect   = GraphicsHelper.GetLabelSize(g, DrawString, 
 						DefaultFormat.Font);
 
@@ -341,7 +341,7 @@ namespace Dratalin.UI
 				if (LineFormats.Count >= (LineIndex + 1))
 					DefaultFormat = (LineFormat)LineFormats[LineIndex];
 
-				DrawString = DefaultFormat.IndentString + Text[LineIndex];
+				DrawString = DefaultFormat.IndentString + TextLines[LineIndex];
 				TextRect = GraphicsHelper.GetLabelSize(g, DrawString, 
 						DefaultFormat.Font);
 
@@ -425,7 +425,8 @@ namespace Dratalin.UI
 			if (Text == null && m_Image == null)
 				return;
 
-			Lines = Text.Length;
+			string[] TextLines = Text == null ? new string[] { "" } : Text;
+			Lines = TextLines.Length;
 			Height = Rect.Height;
 			X1 = Rect.X;
 			Y1 = Rect.Y;
@@ -444,7 +445,7 @@ namespace Dratalin.UI
 				if (LineFormats.Count >= (LineIndex + 1))
 					DefaultFormat = (LineFormat)LineFormats[LineIndex];
 
-				DrawString = DefaultFormat.IndentString + Text[LineIndex];
+				DrawString = DefaultFormat.IndentString + TextLines[LineIndex];
 				TextRect = GraphicsHelper.GetLabelSize(g, DrawString, 
 						DefaultFormat.Font);
 
@@ -521,11 +522,12 @@ namespace Dratalin.UI
 				}
 				catch
 				{
-					Bitmap bmp = new Bitmap(m_Image);
-					m_Image = bmp;
-					g.DrawImage(m_Image, r, 0, 0, m_Image.Width, m_Image.Height, 
-							GraphicsUnit.Pixel, imageAttributes);
+					// The copy is made again on every draw, since SetImage restores m_Image.
+					using (Bitmap bmp = new Bitmap(m_Image))
+						g.DrawImage(bmp, r, 0, 0, m_Image.Width, m_Image.Height, 
+								GraphicsUnit.Pixel, imageAttributes);
 				}
+				imageAttributes.Dispose();
 			}
 			else
 				g.DrawImage(m_Image, x, y);

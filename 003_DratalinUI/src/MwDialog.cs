@@ -180,11 +180,12 @@ namespace Dratalin.UI
 
 		public DialogResult ShowDialog(Control Parent)
 		{
-			// A location of (0, 0) is taken to mean unset, and only then is the dialog centered.
+			// A location of (0, 0) is taken to mean unset, and only then is the dialog centered on
+			// the parent's client area, wherever that is on screen.
 			if( ((Point)this.Location).X == 0)
 			{
 				if(this.Location.Y == 0 && Parent != null)
-					this.Location = new Point((Parent.Width - this.Width) / 2, (Parent.Height - this.Height) / 2);
+					this.Location = Parent.PointToScreen(new Point((Parent.ClientSize.Width - this.Width) / 2, (Parent.ClientSize.Height - this.Height) / 2));
 			}
 			return base.ShowDialog();
 		}

@@ -397,6 +397,9 @@ namespace Dratalin.UI
 
             if (NewIndex < -1 || NewIndex >= ListItems.Count)
             {
+                // Nothing was selected either, so nothing changes.
+                if (SelectedIndex == -1)
+                    return;
                 NewIndex = -1;
             }
             else if (NewIndex != -1)
@@ -453,6 +456,7 @@ namespace Dratalin.UI
                 BorderBrush = new SolidBrush(m_BorderColor);
                 g.FillRectangle(BorderBrush, Rect);
                 Rect.Inflate(-m_BorderSize, -m_BorderSize);
+                BorderBrush.Dispose();
             }
 
             BorderBrush = new SolidBrush(BackColor);
@@ -460,12 +464,14 @@ namespace Dratalin.UI
 
             if (m_BorderStyle == System.Windows.Forms.BorderStyle.Fixed3D)
             {
+                BorderBrush.Dispose();
                 BorderBrush = new SolidBrush(m_BorderColor);
                 g.FillRectangle(BorderBrush, Rect.Left, Rect.Top,
                     Rect.Right, Rect.Top + m_BorderSize);
                 g.FillRectangle(BorderBrush, Rect.Left, Rect.Top,
                     Rect.Left + m_BorderSize, Rect.Bottom);
 
+                BorderBrush.Dispose();
                 BorderBrush = new SolidBrush(m_BorderShadowColor);
                 g.FillRectangle(BorderBrush, Rect.Left, Rect.Bottom - m_BorderSize,
                     Rect.Right, Rect.Bottom);
@@ -652,14 +658,16 @@ namespace Dratalin.UI
             // paint that runs.
             m_VScroll.EndUpdate();
 
-            // Redraws only m_ItemToDraw into the existing buffer. It uses the rectangle that item
-            // kept from the last full pass.
+            // Redraws only m_ItemToDraw into the kept bitmap, bound to this paint, and skips the
+            // full pass. It uses the rectangle that item kept from the last full pass.
             if (m_QuickDraw)
             {
                 m_QuickDraw = false;
+                m_paintBuffer.Init(e, this.ClientRectangle, m_bitmap);
                 DrawItem();
                 m_paintBuffer.Flush(false);
                 base.OnPaint(e);
+                return;
             }
 
             // The first paint creates the buffer. m_Repaint is forced so that the border and title
@@ -790,7 +798,7 @@ namespace Dratalin.UI
                     NextIndex = System.Math.Max(0, System.Math.Min(NextIndex, ListItems.Count - 1));
                     m_VScroll.Value = NextIndex;
                 }
-                else if (NewIndex == -1 && e.Y < m_ListRectangle.Bottom)
+                else if (NewIndex == -1 && e.Y < m_ListRectangle.Top)
                 {
                     m_InScroll = true;
                     int NextIndex = m_VScroll.Value + 1;
@@ -893,6 +901,8 @@ namespace Dratalin.UI
 
         private void m_ListItems_CollectionChanged(object sender, System.EventArgs e)
         {
+            // A full repaint sets the scrollbar's Maximum to the new count.
+            m_Repaint = true;
             SetExpansion();
             Refresh();
         }

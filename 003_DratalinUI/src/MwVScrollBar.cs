@@ -144,12 +144,8 @@ namespace Dratalin.UI
             {
                 if (this.m_Value > this.m_Minimum)
                 {
-                    // The Value setter already raises ValueChanged when the value differs, so
-                    // handlers receive the event twice for one click. The same happens on every
-                    // move and release of a drag.
+                    // The Value setter raises ValueChanged when the value differs.
                     this.Value = Math.Max(this.m_Minimum, this.m_Value - this.m_SmallChange);
-                    if (this.ValueChanged != null)
-                        this.ValueChanged(this, null);
                 }
             }
             else if (this.m_DownScroll.Contains(e.X, e.Y))
@@ -157,8 +153,6 @@ namespace Dratalin.UI
                 if (this.m_Value < this.m_Maximum)
                 {
                     this.Value = Math.Min(this.m_Maximum, this.m_Value + this.m_SmallChange);
-                    if (this.ValueChanged != null)
-                        this.ValueChanged(this, null);
                 }
             }
             else if (this.m_ScrollPosition.Contains(e.X, e.Y))
@@ -169,14 +163,10 @@ namespace Dratalin.UI
             else if (e.Y < this.m_ScrollPosition.Y && this.m_Value > this.m_Minimum)
             {
                 this.Value = Math.Max(this.m_Minimum, this.m_Value - this.m_LargeChange);
-                if (this.ValueChanged != null)
-                    this.ValueChanged(this, null);
             }
             else if (this.m_Value < this.m_Maximum)
             {
                 this.Value = Math.Min(this.m_Maximum, this.m_Value + this.m_LargeChange);
-                if (this.ValueChanged != null)
-                    this.ValueChanged(this, null);
             }
 
             base.OnMouseDown(e);
@@ -190,8 +180,8 @@ namespace Dratalin.UI
             {
                 SetScrollPosition(e.Y);
                 this.Value = CalculateValue(this.m_ScrollPosition.Y);
-                if (this.ValueChanged != null)
-                    this.ValueChanged(this, null);
+                // Redraws the thumb under the pointer also when the value stays the same.
+                this.Refresh();
             }
 
             base.OnMouseMove(e);
@@ -202,8 +192,8 @@ namespace Dratalin.UI
                 SetScrollPosition(e.Y);
                 this.Value = CalculateValue(this.m_ScrollPosition.Y);
                 this.m_InScroll = false;
-                if (this.ValueChanged != null)
-                    this.ValueChanged(this, null);
+                // Redraws the thumb at the position of the value.
+                this.Refresh();
             }
 
             base.OnMouseUp(e);
@@ -354,6 +344,7 @@ namespace Dratalin.UI
                 SolidBrush BorderBrush = new SolidBrush(this.m_BorderColor);
 
                 g.FillRectangle(BorderBrush, Rect);
+                BorderBrush.Dispose();
                 // Shrinks by one so the inner area stays inside the pixel grid before the border
                 // width is removed.
                 Rect.Width -= 1;
@@ -371,11 +362,13 @@ namespace Dratalin.UI
                 g.FillRectangle(BorderBrush, Rect.Left, Rect.Top, Rect.Width, m_BorderSize);
                 g.FillRectangle(BorderBrush, Rect.Left, Rect.Top, m_BorderSize, Rect.Height);
 
+                BorderBrush.Dispose();
                 BorderBrush = new SolidBrush(this.m_BorderColor);
                 g.FillRectangle(BorderBrush, Rect.Left, Rect.Bottom - m_BorderSize, Rect.Width, m_BorderSize);
                 // The right edge starts one pixel lower so it does not overdraw the top shadow
                 // corner.
                 g.FillRectangle(BorderBrush, Rect.Right - m_BorderSize, Rect.Top + 1, m_BorderSize, Rect.Height - 1);
+                BorderBrush.Dispose();
 
                 Rect.Inflate(-m_BorderSize, -m_BorderSize);
             }

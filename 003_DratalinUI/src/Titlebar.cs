@@ -265,6 +265,7 @@ namespace Dratalin.UI
 					g.DrawImage(m_Image, r, 0, 0, m_Image.Width, m_Image.Height, 
 							GraphicsUnit.Pixel, imageAttributes);
 				}
+				imageAttributes.Dispose();
 			}
 			else
 				g.DrawImage(m_Image, x, y);

@@ -63,6 +63,10 @@ namespace Dratalin.UI.Tests
             item.Value = false;
             Draw(item, 50);
             Assert.Equal(Color.Blue.ToArgb(), Pixel(Ui.Centre(item.ImageRectangle)).ToArgb());
+
+            item.Text = null;
+            Assert.NotEqual(RectangleF.Empty, Draw(item, 50));
+            Assert.Equal(Color.Blue.ToArgb(), Pixel(Ui.Centre(item.ImageRectangle)).ToArgb());
         }
     }
 }

@@ -12,7 +12,7 @@ namespace Dratalin.UI.Tests
         {
             Form parent = new Form();
             parent.StartPosition = FormStartPosition.Manual;
-            parent.Location = Point.Empty;
+            parent.Location = new Point(40, 30);
             parent.Size = new Size(640, 480);
             parent.Show();
             MwDialog dialog = new MwDialog();
@@ -46,7 +46,8 @@ namespace Dratalin.UI.Tests
 
             Assert.Equal(DialogResult.No, result);
             Assert.Equal("Pump", title);
-            Assert.Equal(new Point((parent.Width - dialog.Width) / 2, (parent.Height - dialog.Height) / 2), shownAt);
+            Rectangle client = parent.RectangleToScreen(parent.ClientRectangle);
+            Assert.Equal(new Point(client.X + (client.Width - dialog.Width) / 2, client.Y + (client.Height - dialog.Height) / 2), shownAt);
             dialog.Dispose();
             parent.Dispose();
         }

@@ -81,6 +81,7 @@ namespace Dratalin.UI.Tests
 
             AddItems(8);
             Assert.True(ScrollBar.Visible);
+            Assert.Equal(9, ScrollBar.Maximum);
             int top = m_List.ListItems[0].Rectangle.Y;
 
             ScrollBar.Value = 3;
@@ -117,6 +118,23 @@ namespace Dratalin.UI.Tests
 
             Assert.Equal(2, ScrollBar.Value);
             Assert.DoesNotContain("ItemClicked", m_Events);
+        }
+
+        [Fact]
+        public void DrawListItemRedrawsOnlyThatItemAfterAFullPaint()
+        {
+            AddItems(2);
+            int paints = 0;
+            m_List.Paint += delegate { paints++; };
+            Exception error = null;
+            System.Threading.ThreadExceptionEventHandler onError = delegate(object o, System.Threading.ThreadExceptionEventArgs e) { error = e.Exception; };
+            Application.ThreadException += onError;
+
+            m_List.DrawListItem(1);
+
+            Application.ThreadException -= onError;
+            Assert.Null(error);
+            Assert.Equal(1, paints);
         }
 
         [Fact]
