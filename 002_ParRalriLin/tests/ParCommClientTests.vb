@@ -88,9 +88,11 @@ Public Class ParCommClientTests
         ConnectTcp()
         Assert.True(m_Client.Connected)
 
-        WaitFor(Function() Not m_Client.Connected)
+        ' The link is down only for a pass or two before it is opened again, too briefly to poll
+        ' for, so the drop shows as a second SUCCESS and a new connection at the listener.
         WaitFor(Function() m_Results.Count >= 2)
         Assert.Equal(ParCommClient.CommError.COMMERR_SUCCESS, m_Results(1))
+        Assert.True(m_Listener.Pending())
     End Sub
 
     <Fact>
