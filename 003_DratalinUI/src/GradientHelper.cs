@@ -83,9 +83,8 @@ namespace Dratalin.UI
 			TRIVERTEX[] v = new TRIVERTEX[] {new TRIVERTEX(Rectangle.X, Rectangle.Y, StartColor), 
 													 new TRIVERTEX(Rectangle.Right, Rectangle.Bottom, EndColor)};
 
-			// Indices 0 and 1 pick the two vertices as the rectangle's corners; the direction
-			// constants happen to equal those indices.
-			GRADIENT_RECT[] g = new GRADIENT_RECT[] {new GRADIENT_RECT(GRADIENT_FILL_RECT_H, GRADIENT_FILL_RECT_V)};
+			// Indices 0 and 1 pick the two vertices as the rectangle's corners.
+			GRADIENT_RECT[] g = new GRADIENT_RECT[] {new GRADIENT_RECT(0, 1)};
 
 			try
 			{
@@ -118,7 +117,7 @@ namespace Dratalin.UI
             TRIVERTEX[] v = new TRIVERTEX[] {new TRIVERTEX(Rectangle.X, Rectangle.Y, StartColor), 
 													 new TRIVERTEX(Rectangle.Right, Rectangle.Bottom, EndColor)};
 
-            GRADIENT_RECT[] g = new GRADIENT_RECT[] {new GRADIENT_RECT(GRADIENT_FILL_RECT_H, GRADIENT_FILL_RECT_V)};
+            GRADIENT_RECT[] g = new GRADIENT_RECT[] {new GRADIENT_RECT(0, 1)};
 
             try
             {

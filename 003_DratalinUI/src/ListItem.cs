@@ -303,7 +303,7 @@ namespace Dratalin.UI
 				// picked, or DefaultFormat. For example, with two formats the third and later
 				// lines take the second format.
 				if (LineFormats.Count >= (LineIndex + 1))
-					DefaultFormat = (LineFormat)LineFormats[LineIndex];
+					DefaultFormat = LineFormats[LineIndex];
 
 				DrawString = DefaultFormat.IndentString + TextLines[LineIndex];
 				TextRect   = GraphicsHelper.GetLabelSize(g, DrawString, 
@@ -339,7 +339,7 @@ namespace Dratalin.UI
 			for (int LineIndex = 0;  LineIndex < LinesToDraw;  LineIndex++)
 			{
 				if (LineFormats.Count >= (LineIndex + 1))
-					DefaultFormat = (LineFormat)LineFormats[LineIndex];
+					DefaultFormat = LineFormats[LineIndex];
 
 				DrawString = DefaultFormat.IndentString + TextLines[LineIndex];
 				TextRect = GraphicsHelper.GetLabelSize(g, DrawString, 
@@ -443,7 +443,7 @@ namespace Dratalin.UI
 			for (int LineIndex = 0;  LineIndex < Lines;  LineIndex++)
 			{
 				if (LineFormats.Count >= (LineIndex + 1))
-					DefaultFormat = (LineFormat)LineFormats[LineIndex];
+					DefaultFormat = LineFormats[LineIndex];
 
 				DrawString = DefaultFormat.IndentString + TextLines[LineIndex];
 				TextRect = GraphicsHelper.GetLabelSize(g, DrawString, 

@@ -182,7 +182,7 @@ namespace Dratalin.UI
 		{
 			// A location of (0, 0) is taken to mean unset, and only then is the dialog centered on
 			// the parent's client area, wherever that is on screen.
-			if( ((Point)this.Location).X == 0)
+			if(this.Location.X == 0)
 			{
 				if(this.Location.Y == 0 && Parent != null)
 					this.Location = Parent.PointToScreen(new Point((Parent.ClientSize.Width - this.Width) / 2, (Parent.ClientSize.Height - this.Height) / 2));

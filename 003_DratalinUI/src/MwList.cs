@@ -390,9 +390,9 @@ namespace Dratalin.UI
         /// </summary>
         private void SetSelectedIndex(int NewIndex)
         {
-            bool OldSelectedIndex = (NewIndex != SelectedIndex);
+            bool IndexChanged = (NewIndex != SelectedIndex);
 
-            if (!OldSelectedIndex)
+            if (!IndexChanged)
                 return;
 
             if (NewIndex < -1 || NewIndex >= ListItems.Count)
@@ -418,7 +418,7 @@ namespace Dratalin.UI
             SetExpansion();
             Refresh();
 
-            if (OldSelectedIndex && SelectedIndexChanged != null)
+            if (IndexChanged && SelectedIndexChanged != null)
                 SelectedIndexChanged(this, null);
         }
         /// <summary>
@@ -501,9 +501,8 @@ namespace Dratalin.UI
 
             // When the view is scrolled past the first item, the scrollbar must stay visible so
             // the user can scroll back up, even if the remaining items fit.
-            bool AtEnd = (m_ScrollStartIndex != 0);
+            bool ShowScrollBar = (m_ScrollStartIndex != 0);
 
-            SolidBrush SelectedBrush = new SolidBrush(m_SelectedColor);
             RectangleF NonIntRect = new RectangleF(Rect.X, Rect.Y, Rect.Width, Rect.Height);
             Pen DividerPen = new Pen(m_DividerColor);
 
@@ -523,9 +522,8 @@ namespace Dratalin.UI
 
                 if (ItemIndex == m_SelectedIndex)
                 {
-                    RectangleF Rect2 = ListItem.Draw(Format, LineFormats, m_SelectedColor, m_BackgroundGradient,
-                                    m_SelectedGradientColor, true, m_Padding, g, NonIntRect, DesignMode);
-                    NonIntRect.Y = Rect2.Y;
+                    NonIntRect.Y = ListItem.Draw(Format, LineFormats, m_SelectedColor, m_BackgroundGradient,
+                                    m_SelectedGradientColor, true, m_Padding, g, NonIntRect, DesignMode).Y;
                 }
                 else
                 {
@@ -539,7 +537,7 @@ namespace Dratalin.UI
                 if (ListItem.Rectangle == Rectangle.Empty)
                 {
                     m_ScrollEndIndex = ItemIndex - 1;
-                    AtEnd = true;
+                    ShowScrollBar = true;
                     break;
                 }
 
@@ -550,7 +548,7 @@ namespace Dratalin.UI
                 //If we dont have any height left we're done
                 if (NonIntRect.Y >= (this.ClientRectangle.Bottom - m_BorderSize))
                 {
-                    AtEnd = true;
+                    ShowScrollBar = true;
                     break;
                 }
 
@@ -562,10 +560,9 @@ namespace Dratalin.UI
             }
 
             DividerPen.Dispose();
-            SelectedBrush.Dispose();
 
             // The scrollbar is shown only when items run past the bottom or the view is scrolled.
-            if (AtEnd)
+            if (ShowScrollBar)
                 m_VScroll.Visible = true;
             else
                 m_VScroll.Visible = false;
@@ -582,10 +579,7 @@ namespace Dratalin.UI
             else
                 Format = LineFormats[0];
 
-            RectangleF Rect;
-            Rectangle ItemRect = ItemToDraw.Rectangle;
-            Rect = new RectangleF(ItemRect.X, ItemToDraw.Rectangle.Y,
-                ItemToDraw.Rectangle.Width, ItemToDraw.Rectangle.Height);
+            RectangleF Rect = ItemToDraw.Rectangle;
 
             if (m_ItemToDraw == m_SelectedIndex)
                 ItemToDraw.DrawItem(Format, LineFormats, m_SelectedColor, m_BackgroundGradient,

@@ -1,7 +1,5 @@
-using Dratalin.UI;
 using System;
 using System.Drawing;
-using System.Linq;
 using System.Windows.Forms;
 
 namespace Dratalin.UI
@@ -89,17 +87,17 @@ namespace Dratalin.UI
                 m_paintBuffer.Init(e, this.ClientRectangle, m_bitmap);
             }
 
-            Graphics eBaseGraphics = m_paintBuffer.Graphics;
+            Graphics g = m_paintBuffer.Graphics;
             Rectangle ClientRect = this.ClientRectangle;
 
-            GradientHelper.FillGradientRectangle(eBaseGraphics, ClientRect, this.BackgroundGradientColor, this.BackColor, this.BackgroundGradient, this.DesignMode);
+            GradientHelper.FillGradientRectangle(g, ClientRect, this.BackgroundGradientColor, this.BackColor, this.BackgroundGradient, this.DesignMode);
             Pen ForeColorPen = new Pen(this.ForeColor);
             SolidBrush ForeBrush = new SolidBrush(this.ForeColor);
             this.m_UpScroll = new Rectangle(ClientRect.X, ClientRect.Y, ClientRect.Width, RECT_HEIGHT);
-            DrawUpScrollButton(eBaseGraphics, this.m_UpScroll, ForeColorPen, ForeBrush, this.BackgroundGradientColor, this.ButtonColor, this.BackgroundGradient);
+            DrawUpScrollButton(g, this.m_UpScroll, ForeColorPen, ForeBrush, this.BackgroundGradientColor, this.ButtonColor, this.BackgroundGradient);
 
             this.m_DownScroll = new Rectangle(ClientRect.X, ClientRect.Bottom - RECT_HEIGHT, ClientRect.Width, RECT_HEIGHT);
-            DrawDownScrollButton(eBaseGraphics, this.m_DownScroll, ForeColorPen, ForeBrush, this.BackgroundGradientColor, this.ButtonColor, this.BackgroundGradient);
+            DrawDownScrollButton(g, this.m_DownScroll, ForeColorPen, ForeBrush, this.BackgroundGradientColor, this.ButtonColor, this.BackgroundGradient);
 
             // What remains between the two arrow buttons is the track. It is stored so drag
             // handling can map positions back to values.
@@ -109,9 +107,9 @@ namespace Dratalin.UI
             // During a drag the thumb is drawn where the mouse put it, not recomputed from Value.
             // This keeps the thumb under the pointer between the truncated value steps.
             if (this.m_InScroll == false)
-                DrawScrollPosition(eBaseGraphics, ClientRect, ForeColorPen, this.BackgroundGradientColor, this.ButtonColor, this.BackgroundGradient);
+                DrawScrollPosition(g, ClientRect, ForeColorPen, this.BackgroundGradientColor, this.ButtonColor, this.BackgroundGradient);
             else
-                DrawScroll(eBaseGraphics, this.m_ScrollPosition, ForeColorPen, this.BackgroundGradientColor, this.ButtonColor, this.BackgroundGradient);
+                DrawScroll(g, this.m_ScrollPosition, ForeColorPen, this.BackgroundGradientColor, this.ButtonColor, this.BackgroundGradient);
 
             ForeColorPen.Dispose();
             ForeBrush.Dispose();
@@ -384,10 +382,10 @@ namespace Dratalin.UI
             // button height, with the tip ARROW_HEIGHT + 1 px above.
             int x1 = Rect.X - 1 + (Rect.Width - ARROW_WIDTH) / 2;
             int x2 = x1 + ARROW_WIDTH + 1;
-            int left = Rect.Y - 1 + 3 * Rect.Height / 4;
-            int top = left - ARROW_HEIGHT - 1;
+            int bottom = Rect.Y - 1 + 3 * Rect.Height / 4;
+            int top = bottom - ARROW_HEIGHT - 1;
 
-            Point[] p = { new Point(x1, left), new Point(x2, left), new Point(x1 + ARROW_HEIGHT, top) };
+            Point[] p = { new Point(x1, bottom), new Point(x2, bottom), new Point(x1 + ARROW_HEIGHT, top) };
             g.FillPolygon(ForeBrush, p);
         }
 
