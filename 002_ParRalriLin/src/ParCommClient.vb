@@ -58,7 +58,7 @@ Friend Class ParCommClient
     Public Sub New()
         ActiveThread = Nothing
         DeadTime = 0
-        CommType = 1
+        CommType = CommInterface.Serial
         SerialPort = 1
         BaudRate = 19200
         Databits = 8
@@ -78,7 +78,7 @@ Friend Class ParCommClient
 
     Public Function SerialLineStatus() As Integer
         'Return comm status
-        If CInt(CommType) = 1 AndAlso Not IsNothing(m_pSerial) Then
+        If CommType = CommInterface.Serial AndAlso Not IsNothing(m_pSerial) Then
             Return m_pSerial.CheckLineStatus()
         Else
             Return 0
@@ -104,9 +104,7 @@ Friend Class ParCommClient
         Dim iRes As Integer
         Dim iBytes As Integer
         Dim arrIn() As Byte
-        Dim thisThr As System.Threading.Thread
 
-        thisThr = System.Threading.Thread.CurrentThread
         m_Running = True
 
         Do While m_Running
@@ -119,7 +117,7 @@ Friend Class ParCommClient
 
                 If Connected = False AndAlso blnSleeping = False Then
                     iRes = OpenComm()
-                    If iRes = 0 Then
+                    If iRes = CommError.COMMERR_SUCCESS Then
                         datLastRead = Now
                         Connected = True
                         RaiseEvent CommResult(CommError.COMMERR_SUCCESS)
@@ -192,7 +190,7 @@ Friend Class ParCommClient
                     End If
                 Case CommInterface.Serial
                     If Not IsNothing(m_pSerial) Then
-                        iB = CInt(m_pSerial.ReadCommBlock(buf, buf.Length))
+                        iB = m_pSerial.ReadCommBlock(buf, buf.Length)
                     End If
             End Select
         Catch

@@ -1,5 +1,3 @@
-Imports System.Net.Sockets
-
 ''' <summary>
 ''' Byte order helpers built on BitConverter, so "not reversed" means the machine's own order
 ''' (little-endian on Windows x86/x64). Out-of-range indexes are swallowed: readers return 0 and
